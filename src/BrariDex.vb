@@ -236,8 +236,8 @@ ByVal e As DataGridViewEditingControlShowingEventArgs) Handles Me.EditingControl
                                 ' A cell holding 1900/1/1 is written as an empty quoted field
                                 ' rather than as an era date.
                                 If DateGet <> DateValue("1900/1/1") Then
-                                    ' Eras 1 to 3 get their own mark; any other era number gets
-                                    ' the last mark.
+                                    ' Eras 1 to 5 get their own mark, as in CalendarCell.Paint; any
+                                    ' other era number gets none.
                                     Select Case JCal.GetEra(DateGet)
                                         Case 1
                                             Line = Line & "明"
@@ -245,8 +245,10 @@ ByVal e As DataGridViewEditingControlShowingEventArgs) Handles Me.EditingControl
                                             Line = Line & "大"
                                         Case 3
                                             Line = Line & "昭"
-                                        Case Else
+                                        Case 4
                                             Line = Line & "平"
+                                        Case 5
+                                            Line = Line & "令"
                                     End Select
                                     ' The year is counted within the era, while month and day come
                                     ' from the DateTime itself.

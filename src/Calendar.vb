@@ -90,7 +90,8 @@ Public Class CalendarCell
         ByVal initialFormattedValue As Object, _
         ByVal dataGridViewCellStyle As DataGridViewCellStyle)
         ' Set the value of the editing control to the current cell value.
-        MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, _
+        ' Mono's base call swaps in its own TextBox editor and disposes this one, so it is skipped there.
+        If Type.GetType("Mono.Runtime") Is Nothing Then MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, _
         dataGridViewCellStyle)
         ' The grid creates the editing control from EditType, so this cast holds while EditType
         ' returns CalendarEditingControl.

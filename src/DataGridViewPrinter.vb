@@ -167,8 +167,9 @@ Class DataGridViewPrinter
                             SF.FormatFlags = StringFormatFlags.NoWrap 'クリップは折り返し無しに設定
                         End If
 
+                        ' Value, not FormattedValue, which throws under Mono for the header's row -1.
                         Dim TX As String = _
-                            CStr(ChdrC.FormattedValue) '文字列
+                            CStr(ChdrC.Value) '文字列
 
                         GH.FillRectangle(SldB, recH)                '背景色塗り
                         GH.DrawString(TX, fnt, FgB, MrecH, SF)      '文字描画

@@ -217,9 +217,10 @@ Public Class ElteMex
                 Exit Sub
             End If
             '//日付が空文字、数値以外、“0”、6桁以外ならば抜ける
-            If _TB_Dt.Text = "" OrElse Not IsNumeric(_TB_Dt.Text) OrElse CInt(_TB_Dt.Text) = 0 OrElse _TB_Dt.Text.Length <> 6 Then Exit Sub
+            ' Mono's Text keeps the mask's "/" literals here, so they are dropped.
+            If _TB_Dt.Text.Replace("/", "") = "" OrElse Not IsNumeric(_TB_Dt.Text.Replace("/", "")) OrElse CInt(_TB_Dt.Text.Replace("/", "")) = 0 OrElse _TB_Dt.Text.Replace("/", "").Length <> 6 Then Exit Sub
             ' E.g. "060305" gives 60305: day 5, month Int(305 / 100) = 3, year 6.
-            _CurVal = CInt(_TB_Dt.Text)
+            _CurVal = CInt(_TB_Dt.Text.Replace("/", ""))
             _HiWk = _CurVal Mod 100
             _TukiWk = Int((_CurVal Mod 10000) / 100)
             _NenWk = Int(_CurVal / 10000)
@@ -369,9 +370,10 @@ Public Class ElteMex
 
     Private Sub _TB_Dt_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _TB_Dt.TextChanged
         Try
-            If _TB_Dt.Text = "" OrElse Not IsNumeric(_TB_Dt.Text) Then Exit Sub
+            ' Mono's Text keeps the mask's "/" literals here, so they are dropped.
+            If _TB_Dt.Text.Replace("/", "") = "" OrElse Not IsNumeric(_TB_Dt.Text.Replace("/", "")) Then Exit Sub
             ' All zeros clears the era, so _MakeDate stores the empty value.
-            If _TB_Dt.Text = "000000" Then
+            If _TB_Dt.Text.Replace("/", "") = "000000" Then
                 _L_Gen.Text = ""
                 _CurGen = ""
             End If
