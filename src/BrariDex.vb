@@ -158,11 +158,13 @@ ByVal e As DataGridViewEditingControlShowingEventArgs) Handles Me.EditingControl
         Try
             If TypeOf e.Control Is DataGridViewTextBoxEditingControl Then
                 Cell = CType(e.Control, DataGridViewTextBoxEditingControl).EditingControlDataGridView.CurrentCell
-                ' A blank value leaves PrvVal as it was; a Nothing value throws before PrvCol and
-                ' PrvRow are recorded.
-                If Trim(Cell.Value.ToString) <> "" Then PrvVal = Cell.Value.ToString
-                PrvCol = Cell.ColumnIndex
-                PrvRow = Cell.RowIndex
+                ' Only a cell whose edit begins with a value is recorded; a blank or Nothing value
+                ' leaves PrvVal, PrvCol and PrvRow as they were.
+                If Trim(Cell.Value.ToString) <> "" Then
+                    PrvVal = Cell.Value.ToString
+                    PrvCol = Cell.ColumnIndex
+                    PrvRow = Cell.RowIndex
+                End If
             End If
         Catch ex As Exception
             Diagnostics.Debug.WriteLine(ex.ToString)
@@ -218,9 +220,9 @@ ByVal e As DataGridViewEditingControlShowingEventArgs) Handles Me.EditingControl
                     For loopC As Integer = 0 To Me.Columns.Count - 1
                         Line = Line & Me.Columns(loopC).Name & Chr(34) & "," & Chr(34)
                     Next loopC
-                    ' Cuts only the last quote, e.g. columns A and B give "A","B"," and write
-                    ' "A","B", with the trailing comma kept.
-                    Line = Line.Substring(0, Line.Length - 1)
+                    ' Cuts the trailing ," as the data lines do, e.g. columns A and B give
+                    ' "A","B"," and write "A","B".
+                    Line = Line.Substring(0, Line.Length - 2)
                     OutStream.WriteLine(Line)
                     For loopR As Integer = 0 To Me.Rows.Count - 1
                         Line = Chr(34)
@@ -229,13 +231,13 @@ ByVal e As DataGridViewEditingControlShowingEventArgs) Handles Me.EditingControl
                                 Line = Line & CStr(Me.Rows(loopR).Cells(loopC).FormattedValue) & Chr(34) & "," & Chr(34)
                             ElseIf TypeOf Me.Columns(loopC) Is DataGridViewCheckBoxColumn Then
                                 ' The opening quote is cut off so the Boolean is written unquoted,
-                                ' e.g. "x",True," and the next field's quote follows.
-                                Line = Line.Substring(0, Line.Length - 1) & CBool(Me.Rows(loopR).Cells(loopC).Value).ToString & "," & Chr(34)
+                                ' e.g. "x",True," and the next field's quote follows. DBNull is False.
+                                Line = Line.Substring(0, Line.Length - 1) & (Not IsDBNull(Me.Rows(loopR).Cells(loopC).Value) AndAlso CBool(Me.Rows(loopR).Cells(loopC).Value)).ToString & "," & Chr(34)
                             ElseIf TypeOf Me.Columns(loopC) Is CalendarColumn Then
-                                DateGet = CDate(Me.Rows(loopR).Cells(loopC).Value)
-                                ' A cell holding 1900/1/1 is written as an empty quoted field
-                                ' rather than as an era date.
-                                If DateGet <> DateValue("1900/1/1") Then
+                                DateGet = If(IsDBNull(Me.Rows(loopR).Cells(loopC).Value), Nothing, CDate(Me.Rows(loopR).Cells(loopC).Value))
+                                ' A cell holding 1900/1/1, Nothing or DBNull is written as an empty
+                                ' quoted field rather than as an era date.
+                                If DateGet <> DateValue("1900/1/1") AndAlso DateGet <> Nothing Then
                                     ' Eras 1 to 5 get their own mark, as in CalendarCell.Paint; any
                                     ' other era number gets none.
                                     Select Case JCal.GetEra(DateGet)
@@ -274,6 +276,8 @@ ByVal e As DataGridViewEditingControlShowingEventArgs) Handles Me.EditingControl
             End If
         Catch ex As Exception
             Diagnostics.Debug.WriteLine(ex.ToString)
+            ' The user is told when the file can't be written, e.g. while another program holds it.
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 

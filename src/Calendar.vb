@@ -26,7 +26,7 @@ Public Class CalendarColumn
             ' Nothing is accepted. Any other value must pass the CalendarCell type check, or an
             ' InvalidCastException is thrown.
             If Not (value Is Nothing) AndAlso _
-             Not value.GetType().IsAssignableFrom(GetType(CalendarCell)) Then
+             Not GetType(CalendarCell).IsAssignableFrom(value.GetType()) Then
                 Throw New InvalidCastException("Must Be a CalendarCell")
             End If
             MyBase.CellTemplate = value
@@ -268,7 +268,8 @@ Public Class CalendarEditingControl
     ''' Creates a new CalendarEditingControl
     ''' </summary>
     Public Sub New()
-        ' Only the EditingControlValueChanged setter changes this flag after construction.
+        ' After construction, value changes (ValChg) and the EditingControlValueChanged setter
+        ' change this flag.
         MyBase.New()
         valueIsChanged = False
     End Sub
@@ -404,10 +405,11 @@ Public Class CalendarEditingControl
     ''' <param name="sender">The source control</param>
     ''' <param name="e">The parameters</param>
     Private Sub ValChg(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.ValueChanged
-        ' Each change is written straight into the grid's current cell, so the cell follows the
-        ' control while editing. EditingControlDataGridView must be set before the value first
-        ' changes.
-        dataGridViewControl.CurrentCell.Value = Value
+        ' Each change marks the current cell dirty; the grid writes the value into the cell when
+        ' the edit ends, and a cancelled edit leaves the cell as it was.
+        ' EditingControlDataGridView must be set before the value first changes.
+        valueIsChanged = True
+        dataGridViewControl.NotifyCurrentCellDirty(True)
     End Sub
 
     ''' <summary>

@@ -174,6 +174,7 @@ Class DataGridViewPrinter
                         GH.FillRectangle(SldB, recH)                '背景色塗り
                         GH.DrawString(TX, fnt, FgB, MrecH, SF)      '文字描画
                         GH.DrawRectangle(Pens.Black, recH.X, recH.Y, recH.Width, recH.Height) '枠線描画
+                        fnt.Dispose() : SldB.Dispose() : FgB.Dispose() : SF.Dispose()
 
                     End If
                 Next
@@ -313,15 +314,16 @@ Class DataGridViewPrinter
                                             TX = CStr(CellX.FormattedValue)
                                             GC.DrawString(TX, fnt, FgB, MrecH, SF) '文字描画
                                         End If
+                                        fnt.Dispose()
 
                                         '列がチェックボックスセルであれば
                                     ElseIf TypeOf DGV.Columns(ColC) Is DataGridViewCheckBoxColumn Then
 
                                         CellX = DGV(ColC, RowC)     'セル取得
 
-                                        ' Only checked cells print a mark. Unchecked cells stay
-                                        ' empty.
-                                        If CBool(CellX.Value) = True Then ' オン
+                                        ' Only checked cells print a mark. Unchecked and DBNull
+                                        ' cells stay empty.
+                                        If Not IsDBNull(CellX.Value) AndAlso CBool(CellX.Value) = True Then ' オン
 
                                             ' 2つの四角の大きさが異なるので
                                             GC.DrawString("□", New Font("MS UI Gothic", 8), Brushes.Black, recH, SF)
@@ -334,11 +336,11 @@ Class DataGridViewPrinter
 
                                         If IsDBNull(CellX.Value) = False Then
                                             Dim TX As String 'テキスト
-                                            ' Values of this column are read as Button instances,
-                                            ' and the Text is printed in a fixed 8-point font that
-                                            ' is not scaled by Rt.
-                                            Dim Btn As Button = CType(CellX.Value, Button)
-                                            TX = Btn.Text           'テキスト設定
+                                            ' A Button value prints its Text, any other value its
+                                            ' formatted text, in a fixed 8-point font that is not
+                                            ' scaled by Rt.
+                                            Dim Btn As Button = TryCast(CellX.Value, Button)
+                                            TX = If(Btn IsNot Nothing, Btn.Text, CStr(CellX.FormattedValue)) 'テキスト設定
                                             GC.DrawString(TX, New Font("MS UI Gothic", 8), FgB, MrecH, SF) 'ボタン文字印刷
                                         End If
 
@@ -395,6 +397,7 @@ Class DataGridViewPrinter
                                                         CellX.InheritedStyle.Font.Style) 'フォント設定
 
                                                 GC.DrawString(TX, CFont, FgB, MrecH, SF) '文字描画
+                                                CFont.Dispose()
                                             End If
                                         End If
                                     Else
@@ -403,6 +406,7 @@ Class DataGridViewPrinter
                                     End If
 
                                     GC.DrawRectangle(Pens.Black, recH.X, recH.Y, recH.Width, recH.Height) '枠線描画
+                                    SldB.Dispose() : FgB.Dispose() : SF.Dispose()
 
                                 End If
                             Next
@@ -413,6 +417,7 @@ Class DataGridViewPrinter
                         ' margin.
                         G.DrawImage(bmp, New RectangleF(LM, _
                             CurH + TM, bmp.Width, bmp.Height))      'DGVを描画
+                        bmp.Dispose()
 
                         CurH += RowH                                '今回最終高さ
                     End If

@@ -333,25 +333,30 @@ Public Class ElteMex
             Select Case e.KeyCode
                 Case Keys.M
                     e.Handled = True
-                    ' Only the era changes here. _CurDt is recomputed on the next text change.
+                    ' The box digits are read again under the new era, so Value follows it.
                     _CurGen = "明"
                     _L_Gen.Text = _CurGen
+                    _MakeDate()
                 Case Keys.T
                     e.Handled = True
                     _CurGen = "大"
                     _L_Gen.Text = _CurGen
+                    _MakeDate()
                 Case Keys.S
                     e.Handled = True
                     _CurGen = "昭"
                     _L_Gen.Text = _CurGen
+                    _MakeDate()
                 Case Keys.H
                     e.Handled = True
                     _CurGen = "平"
                     _L_Gen.Text = _CurGen
+                    _MakeDate()
                 Case Keys.R
                     e.Handled = True
                     _CurGen = "令"
                     _L_Gen.Text = _CurGen
+                    _MakeDate()
             End Select
         Catch ex As Exception
             Debug.WriteLine(ex.ToString)

@@ -23,8 +23,12 @@ Public Class CalendarTests
         Dim Editor = Assert.IsType(Of BrariDex.CalendarEditingControl)(Grid.EditingControl)
         Assert.Equal(#3/5/1994#, Editor.Value)
         Editor.Value = #12/25/2024#
-        Assert.Equal(#12/25/2024#, Grid(0, 0).Value)
         Grid.EndEdit()
+        Assert.Equal(#12/25/2024#, Grid(0, 0).Value)
+        ' Esc cancels an edit: the cell keeps its value.
+        Grid.BeginEdit(True)
+        CType(Grid.EditingControl, BrariDex.CalendarEditingControl).Value = #1/2/2020#
+        Grid.DialogKey(Keys.Escape)
         Assert.Equal(#12/25/2024#, Grid(0, 0).Value)
         Assert.Equal(Today, CDate(Grid(0, Grid.NewRowIndex).Value).Date)
 

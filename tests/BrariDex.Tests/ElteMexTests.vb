@@ -59,6 +59,9 @@ Public Class ElteMexTests
     Public Sub EraKeyPicksTheEra()
         Dim Box = Make(#3/5/2024#)
         Box.Press(Keys.H)
+        ' The shown digits are read under the new era at once.
+        Assert.Equal(#3/5/1994#, Box.Value)
+        Assert.True(Changes > 0)
         Box._TB_Dt.Text = "070101"
         Assert.Equal(#1/1/1995#, Box.Value)
     End Sub

@@ -55,6 +55,12 @@ Public Class GridTests
         Grid.KeyUpWith(Keys.Escape)
         Assert.Equal("b3", Grid(1, 2).Value)
         Assert.Equal("changed", Grid(0, 1).Value)
+        ' An edit that begins on a blank cell leaves it blank on Esc.
+        Grid(1, 2).Value = ""
+        Grid.BeginEdit(True)
+        Grid.EndEdit()
+        Grid.KeyUpWith(Keys.Escape)
+        Assert.Equal("", Grid(1, 2).Value)
         Grid.Close()
     End Sub
 

@@ -56,4 +56,29 @@ Public Class PrintTests
         Grid.Close()
     End Sub
 
+    <Fact>
+    Public Sub NullChecksAndTextButtonsPrint()
+        Dim Grid = TestGrid.Make(New DataGridViewCheckBoxColumn With {.Name = "Check"}, _
+                                 New DataGridViewButtonColumn With {.Name = "Go"})
+        Grid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
+        Grid.Columns(0).Width = 100
+        Grid.Columns(1).Width = 100
+        Grid.AllowUserToAddRows = False
+        Grid.Rows.Add(DBNull.Value, "Go")
+        Grid.Rows.Add(True, "Go")
+        Dim Doc As New Printing.PrintDocument
+        Dim Printer As New BrariDex.DataGridViewPrinter(Grid, Doc)
+        Dim Paper = Doc.DefaultPageSettings.PaperSize
+        Using Page As New Bitmap(Paper.Width, Paper.Height), G As Graphics = Graphics.FromImage(Page)
+            G.Clear(Color.White)
+            Assert.False(Printer.DrawDataGridView(G))
+            ' At a scale of 2 the check column spans 30 to 230: both rows are printed under the header.
+            Assert.Equal(2 + 2, Lines(Page, 225))
+            Dim Row = CInt(Grid.Rows(0).Height * 2)
+            Dim Button As New Rectangle(235, 30 + CInt(Grid.ColumnHeadersHeight * 2) + 3, 190, Row - 6)
+            Assert.NotEqual("", TestGrid.Ink(Page, Button))
+        End Using
+        Grid.Close()
+    End Sub
+
 End Class
