@@ -283,7 +283,7 @@ ByVal e As DataGridViewEditingControlShowingEventArgs) Handles Me.EditingControl
 
 #End Region
 
-#Region " Row Header ¨ Row Index "
+#Region " Row Header → Row Index "
 
     Private Sub Me_RowPostPaint(ByVal sender As Object, _
 ByVal e As System.Windows.Forms.DataGridViewRowPostPaintEventArgs) Handles Me.RowPostPaint

@@ -23,7 +23,7 @@ Public Class ExampleForm
 
         Dim Kind As New DataGridViewComboBoxColumn With {.Name = "Kind"}
         Kind.Items.AddRange("A", "B", "C")
-        ' Mono throws when a column is added in DisplayedCellsExceptHeader mode (PROJECT.md, M1).
+        ' Mono throws when a column is added in DisplayedCellsExceptHeader mode.
         Grid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
         Grid.Columns.Add(New DataGridViewCheckBoxColumn With {.Name = "Check"})
         Grid.Columns.Add(New DataGridViewTextBoxColumn With {.Name = "Name"})

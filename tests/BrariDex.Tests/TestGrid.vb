@@ -9,7 +9,7 @@ Public Class TestGrid
 
     Public Shared Function Make(ParamArray Cols() As DataGridViewColumn) As TestGrid
         Dim Grid As New TestGrid
-        ' Mono throws when a column is added in DisplayedCellsExceptHeader mode (PROJECT.md, M1).
+        ' Mono throws when a column is added in DisplayedCellsExceptHeader mode.
         Grid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
         Grid.Columns.AddRange(Cols)
         Grid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.DisplayedCellsExceptHeader
