@@ -109,11 +109,11 @@ Class DataGridViewPrinter
                         SF.Alignment = StringAlignment.Center       '中央寄せ
                         SF.LineAlignment = StringAlignment.Center   '中央寄せ
                         Dim recH As RectangleF = _
-                            New RectangleF(BC * Rt, 0, ClmW(i) * Rt, CSng(HdrH)) '長方形
+                            New RectangleF(BC * Rt, 0, ClmW(i) * Rt, HdrH) '長方形
                         ' Text rectangle inset by one unit so drawn text does not cover the border
                         ' line.
                         Dim MrecH As RectangleF = _
-                            New RectangleF(BC * Rt + 1, 1, ClmW(i) * Rt - 1, CSng(HdrH) - 1) 'マージン込み長方形
+                            New RectangleF(BC * Rt + 1, 1, ClmW(i) * Rt - 1, HdrH - 1) 'マージン込み長方形
 
                         BC += ClmW(i)                               '次の列開始位置
 
@@ -195,7 +195,6 @@ Class DataGridViewPrinter
     ''' <returns>続きのページがあればTrue</returns>
     Public Function DrawDataGridView(ByVal G As Graphics) As Boolean
 
-        Dim byteValue(0) As Byte                                    'コード回避用
         ' Converts image cell values, such as byte arrays, to Image objects for drawing.
         Dim icv As ImageConverter = New ImageConverter              'Icon⇒Bitmap変換用
 
@@ -318,8 +317,6 @@ Class DataGridViewPrinter
 
                                         '列がチェックボックスセルであれば
                                     ElseIf TypeOf DGV.Columns(ColC) Is DataGridViewCheckBoxColumn Then
-
-                                        CellX = DGV(ColC, RowC)     'セル取得
 
                                         ' Only checked cells print a mark. Unchecked and DBNull
                                         ' cells stay empty.
