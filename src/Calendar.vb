@@ -315,7 +315,7 @@ Public Class CalendarEditingControl
     Function EditingControlWantsInputKey(ByVal key As Keys, ByVal dataGridViewWantsInputKey As Boolean) As Boolean Implements _
         IDataGridViewEditingControl.EditingControlWantsInputKey
 
-        ' Let the DateTimePicker handle the keys listed.
+        ' Let the ElteMex handle the keys listed.
         Select Case (key And Keys.KeyCode)
             ' Navigation keys stay with the editing control, so they move within the date rather
             ' than between cells.

@@ -65,8 +65,8 @@ Public Class ElteMex
     Private Sub _SetVal()
         Try
             _DoWork = False
-            ' #12:00:00 AM# equals Date's default value. It and any 1900 date count as empty.
-            If _CurDt = #12:00:00 AM# OrElse _CurDt.Year = 1900 Then
+            ' Date's default value and any 1900 date count as empty.
+            If _CurDt = Date.MinValue OrElse _CurDt.Year = 1900 Then
                 _CurDt = DateValue("1900/1/1")
                 _TmpDt = _CurDt
                 _CurGen = ""
@@ -159,13 +159,13 @@ Public Class ElteMex
             ' Reiwa returns the kanji, earlier eras return a letter. _MakeDate accepts both forms.
             If _TDay >= DateValue("2019/05/01") Then Return "令"
             '//戻り値に元号を設定する
-            Dim iEraLen As Integer
+            Dim iEra As Integer
             ' JapaneseCalendar numbers Meiji as 1 through Heisei as 4. Dates before its range
             ' throw, and the Catch then returns "".
-            iEraLen = _JCal.GetEra(_TDay)
+            iEra = _JCal.GetEra(_TDay)
             Dim CODES() As String = {Gen1, Gen2, Gen3, Gen4, Gen5}
-            If iEraLen >= 1 And iEraLen <= 4 Then
-                egen = CODES(iEraLen - 1)
+            If iEra >= 1 And iEra <= 4 Then
+                egen = CODES(iEra - 1)
             Else
                 egen = ""
             End If
@@ -182,10 +182,10 @@ Public Class ElteMex
             If _TDay.Year = 1900 Then Return 0
             ' E.g. 2024 gives 2024 - 2018 = 6.
             If _TDay >= DateValue("2019/05/01") Then Return _TDay.Year - 2018
-            Dim _Pwl As Integer
-            _Pwl = _JCal.GetEra(_TDay)
+            Dim _Era As Integer
+            _Era = _JCal.GetEra(_TDay)
             '//戻り値に、年数を設定
-            Select Case _Pwl
+            Select Case _Era
                 Case 1, 2, 3, 4 '平成、昭和、大正、明治の場合
                     Return _JCal.GetYear(_TDay)
                 Case Else
@@ -277,10 +277,8 @@ Public Class ElteMex
 
     Private Sub _Resz()
         Try
-            Dim _Wk As New Size
             ' _G draws on an off-screen bitmap and is used only to measure the widest mask text.
-            _Wk = TextRenderer.MeasureText(_G, "00/00/00", _TB_Dt.Font)
-            _TB_Dt.Size = New Size(_Wk.Width, _Wk.Height)
+            _TB_Dt.Size = TextRenderer.MeasureText(_G, "00/00/00", _TB_Dt.Font)
             '//_L_Genのサイズは自動で変更する
             _TB_Dt.Left = _L_Gen.Width + 2
             _P_UI.Height = _L_Gen.Height + 3
