@@ -218,9 +218,10 @@ Public Class ElteMex
             End If
             '//日付が空文字、数値以外、“0”、6桁以外ならば抜ける
             ' Mono's Text keeps the mask's "/" literals here, so they are dropped.
-            If _TB_Dt.Text.Replace("/", "") = "" OrElse Not IsNumeric(_TB_Dt.Text.Replace("/", "")) OrElse CInt(_TB_Dt.Text.Replace("/", "")) = 0 OrElse _TB_Dt.Text.Replace("/", "").Length <> 6 Then Exit Sub
+            Dim _Digits As String = _TB_Dt.Text.Replace("/", "")
+            If _Digits = "" OrElse Not IsNumeric(_Digits) OrElse CInt(_Digits) = 0 OrElse _Digits.Length <> 6 Then Exit Sub
             ' E.g. "060305" gives 60305: day 5, month Int(305 / 100) = 3, year 6.
-            _CurVal = CInt(_TB_Dt.Text.Replace("/", ""))
+            _CurVal = CInt(_Digits)
             _HiWk = _CurVal Mod 100
             _TukiWk = Int((_CurVal Mod 10000) / 100)
             _NenWk = Int(_CurVal / 10000)
@@ -374,9 +375,10 @@ Public Class ElteMex
     Private Sub _TB_Dt_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _TB_Dt.TextChanged
         Try
             ' Mono's Text keeps the mask's "/" literals here, so they are dropped.
-            If _TB_Dt.Text.Replace("/", "") = "" OrElse Not IsNumeric(_TB_Dt.Text.Replace("/", "")) Then Exit Sub
+            Dim _Digits As String = _TB_Dt.Text.Replace("/", "")
+            If _Digits = "" OrElse Not IsNumeric(_Digits) Then Exit Sub
             ' All zeros clears the era, so _MakeDate stores the empty value.
-            If _TB_Dt.Text.Replace("/", "") = "000000" Then
+            If _Digits = "000000" Then
                 _L_Gen.Text = ""
                 _CurGen = ""
             End If
